@@ -6,15 +6,6 @@ using System.Diagnostics;
 using System.Linq;
 using System.IO;
 using UiPath.Core;
-using UiPath.Core.Activities.Storage;
-using UiPath.Orchestrator.Client.Models;
-using UiPath.Testing;
-using UiPath.Testing.Activities.TestData;
-using UiPath.Testing.Activities.TestDataQueues.Enums;
-using UiPath.Testing.Enums;
-using UiPath.UIAutomationNext.API.Contracts;
-using UiPath.UIAutomationNext.API.Models;
-using UiPath.UIAutomationNext.Enums;
 
 using Namespace_c430;
 
