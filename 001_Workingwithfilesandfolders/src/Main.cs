@@ -137,19 +137,19 @@ namespace Working_with_files_and_folders
         private System.Activities.Activity GetImplementation()
         {
             // Empty if the user cancels the dialog; the later steps read it without checking.
-            var __Variable1 = new System.Activities.Variable<string>
+            var inputFilePath = new System.Activities.Variable<string>
             {
                 Name = "InputFilePath", 
                 Modifiers = VariableModifiers.None
             };
             // Holds the selected file's metadata; the path arithmetic in the Multiple Assign
             // depends on its Name, Extension and Directory.
-            var __Variable2 = new System.Activities.Variable<System.IO.FileInfo>
+            var inputFileInfo = new System.Activities.Variable<System.IO.FileInfo>
             {
                 Name = "InputFileInfo", 
                 Modifiers = VariableModifiers.None
             };
-            var __Variable3 = new System.Activities.Variable<string>
+            var inputFolderPath = new System.Activities.Variable<string>
             {
                 Name = "InputFolderPath", 
                 Modifiers = VariableModifiers.None
@@ -157,32 +157,32 @@ namespace Working_with_files_and_folders
             // This local variable has the same name as the ExtractedFolderPath input argument.
             // Inside this sequence the VB expressions resolve the name to this string variable, so
             // the argument's value is not read by any step shown here.
-            var __Variable4 = new System.Activities.Variable<string>
+            var extractedFolderPath = new System.Activities.Variable<string>
             {
                 Name = "ExtractedFolderPath", 
                 Modifiers = VariableModifiers.None
             };
             // Always a sibling folder of the input file, so it lies outside the extracted folder
             // and survives the final delete.
-            var __Variable5 = new System.Activities.Variable<string>
+            var contractsFolderPath = new System.Activities.Variable<string>
             {
                 Name = "ContractsFolderPath", 
                 Modifiers = VariableModifiers.None
             };
             // Declared but never assigned or read by any step shown here.
-            var __Variable6 = new System.Activities.Variable<string>
+            var invoicesFolderPath = new System.Activities.Variable<string>
             {
                 Name = "InvoicesFolderPath", 
                 Modifiers = VariableModifiers.None
             };
             // Declared but never assigned or read by any step shown here.
-            var __Variable7 = new System.Activities.Variable<string>
+            var processedFolderPath = new System.Activities.Variable<string>
             {
                 Name = "ProcessedFolderPath", 
                 Modifiers = VariableModifiers.None
             };
             // Filled by the existence check and read only by the If that follows it.
-            var __Variable8 = new System.Activities.Variable<bool>
+            var folderExists = new System.Activities.Variable<bool>
             {
                 Name = "FolderExists", 
                 Modifiers = VariableModifiers.None
@@ -193,7 +193,7 @@ namespace Working_with_files_and_folders
             // anything left in it, including PDFs that were not moved, is removed with it.
             return Init(new System.Activities.Statements.Sequence
             {
-                Variables = {__Variable1, __Variable2, __Variable3, __Variable4, __Variable5, __Variable6, __Variable7, __Variable8}, 
+                Variables = {inputFilePath, inputFileInfo, inputFolderPath, extractedFolderPath, contractsFolderPath, invoicesFolderPath, processedFolderPath, folderExists}, 
                 Activities = 
                 {
                     Init(new UiPath.Core.Activities.SelectFile
