@@ -24,10 +24,10 @@ namespace Working_with_files_and_folders
         
         public Main()
         {
-            // EvaluationOrder -1 leaves ordering to the runtime; with a null expression the
+            // An unspecified EvaluationOrder leaves ordering to the runtime; with a null expression the
             // argument is unbound unless a caller supplies it.
             this.ExtractedFolderPath = new InArgument<System.IO.DirectoryInfo>() { 
-                Expression = null, EvaluationOrder = -1
+                Expression = null, EvaluationOrder = Argument.UnspecifiedEvaluationOrder
             };
             // These namespaces and the assembly references below make up the context the VB
             // expressions are resolved in; removing one that an expression relies on breaks it.

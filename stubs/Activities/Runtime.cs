@@ -102,6 +102,7 @@ namespace System.Activities
 
     public abstract class Argument
     {
+        public const int UnspecifiedEvaluationOrder = -1;
         public ActivityWithResult Expression { get; set; }
         public int EvaluationOrder { get; set; }
     }
