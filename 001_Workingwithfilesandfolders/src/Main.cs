@@ -7,7 +7,7 @@ using System.Linq;
 using System.IO;
 using UiPath.Core;
 
-using Namespace_c430;
+using Working_with_files_and_folders.CompiledExpressions;
 
 namespace Working_with_files_and_folders
 {
@@ -123,7 +123,7 @@ namespace Working_with_files_and_folders
             // Points the VB expression texts at a precompiled expression root, so the strings such
             // as "InputFilePath" are evaluated through that root rather than compiled at run time;
             // any change to an expression text has to match what that root provides.
-            System.Activities.Expressions.CompiledExpressionInvoker.SetCompiledExpressionRootForImplementation(this, new Namespace_c430.Main_Expressions(this));
+            System.Activities.Expressions.CompiledExpressionInvoker.SetCompiledExpressionRootForImplementation(this, new CompiledExpressions.Main_Expressions(this));
             // This must be assigned before the implementation delegate runs, because Init adds to
             // it and would throw on null.
             IdRefDictionary = new System.Collections.Generic.Dictionary<object, string>();

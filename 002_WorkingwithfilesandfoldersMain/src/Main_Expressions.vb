@@ -1,4 +1,4 @@
-Namespace Global.Namespace_c430
+Namespace Global.Working_with_files_and_folders.CompiledExpressions
     ''' <summary>
     ''' The compiled expression root of Main: each VB expression text of its implementation, in the form it is
     ''' used there, with the names of the locations it reads and that same text as code. The id of an
